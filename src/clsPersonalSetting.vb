@@ -1093,7 +1093,7 @@ Public Class clsPersonalSetting
                             End Select
                             Return False
                         End If
-                        If Not tdb.bExNonQuery(clsSQL.SaveCMPAcupMain(2, psLocationID, "", "", Nothing, dtAcupMain.Rows(index).Item("cmpAcup_id").ToString()), True, "", "tcma") Then
+                        If Not tdb.bExNonQuery(clsSQL.SaveCMPAcupMain(2, psLocationID, "", "", dtAcupMain.Rows(index), dtAcupMain.Rows(index).Item("cmpAcup_id").ToString()), True, "", "tcma") Then
                             Select Case msLang
                                 Case "tc" : MsgBox("儲存失敗", MsgBoxStyle.Critical, "錯誤")
                                 Case "sc" : MsgBox("储存失败", MsgBoxStyle.Critical, "錯誤")
@@ -1133,9 +1133,9 @@ Public Class clsPersonalSetting
                     Case DataRowState.Deleted
                         ' The deleted copy row is restored only so that its ids can be read.
                         dtAcupDtl.Rows(index).RejectChanges()
-                        ' The delete is keyed by the row's cmpAcup_id. cmpAcupDtl_id is not
-                        ' passed.
-                        If Not tdb.bExNonQuery(clsSQL.SaveCMPAcupDetail(2, psLocationID, "", Nothing, dtAcupDtl.Rows(index).Item("cmpAcup_id").ToString()), True, "", "tcma") Then
+                        ' The row is passed, so the delete is keyed by its cmpAcup_id and
+                        ' cmpAcupDtl_id and removes that point alone.
+                        If Not tdb.bExNonQuery(clsSQL.SaveCMPAcupDetail(2, psLocationID, "", dtAcupDtl.Rows(index), dtAcupDtl.Rows(index).Item("cmpAcup_id").ToString()), True, "", "tcma") Then
                             Select Case msLang
                                 Case "tc" : MsgBox("儲存失敗", MsgBoxStyle.Critical, "錯誤")
                                 Case "sc" : MsgBox("储存失败", MsgBoxStyle.Critical, "錯誤")
@@ -1275,7 +1275,7 @@ Public Class clsPersonalSetting
                             End Select
                             Return False
                         End If
-                        If Not tdb.bExNonQuery(clsSQL.SaveCMPFormulaMain(2, psLocationID, "", "", Nothing, dtPresMain.Rows(index).Item("cmpFormula_id").ToString()), True, "", "tcma") Then
+                        If Not tdb.bExNonQuery(clsSQL.SaveCMPFormulaMain(2, psLocationID, "", "", dtPresMain.Rows(index), dtPresMain.Rows(index).Item("cmpFormula_id").ToString()), True, "", "tcma") Then
                             Select Case msLang
                                 Case "tc" : MsgBox("儲存失敗", MsgBoxStyle.Critical, "錯誤")
                                 Case "sc" : MsgBox("储存失败", MsgBoxStyle.Critical, "錯誤")
@@ -1315,8 +1315,9 @@ Public Class clsPersonalSetting
                     Case DataRowState.Deleted
                         ' The deleted copy row is restored only so that cmpFormula_id can be read.
                         dtPresDtl.Rows(index).RejectChanges()
-                        ' The delete is keyed by the row's cmpFormula_id. herb_id is not passed.
-                        If Not tdb.bExNonQuery(clsSQL.SaveCMPFormulaDetail(2, psLocationID, "", Nothing, dtPresDtl.Rows(index).Item("cmpFormula_id").ToString()), True, "", "tcma") Then
+                        ' The row is passed, so the delete is keyed by its cmpFormula_id and herb_id
+                        ' and removes that herb alone.
+                        If Not tdb.bExNonQuery(clsSQL.SaveCMPFormulaDetail(2, psLocationID, "", dtPresDtl.Rows(index), dtPresDtl.Rows(index).Item("cmpFormula_id").ToString()), True, "", "tcma") Then
                             Select Case msLang
                                 Case "tc" : MsgBox("儲存失敗", MsgBoxStyle.Critical, "錯誤")
                                 Case "sc" : MsgBox("储存失败", MsgBoxStyle.Critical, "錯誤")
