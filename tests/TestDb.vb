@@ -96,3 +96,21 @@ Public MustInherit Class DbTest
     End Function
 
 End Class
+
+Public Module TestRows
+    ''' <summary>
+    ''' Adds a row to pdt from field/value pairs and returns it.
+    ''' </summary>
+    Public Function AddRow(ByVal pdt As DataTable, ParamArray pValues() As Object) As DataRow
+        Dim row As DataRow = pdt.NewRow()
+        For i As Integer = 0 To pValues.Length - 2 Step 2
+            row(pValues(i)) = pValues(i + 1)
+        Next
+        pdt.Rows.Add(row)
+        Return row
+    End Function
+
+    Public Function FindRow(ByVal pdt As DataTable, ByVal psField As String, ByVal pValue As String) As DataRow
+        Return pdt.Select(psField & " = '" & pValue & "'")(0)
+    End Function
+End Module

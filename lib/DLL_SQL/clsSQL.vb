@@ -49,14 +49,14 @@ Public Class clsSQL
     End Function
 
     Public Function CMPPresFormulaDtl(ByVal psStaffID As String) As MySqlCommand
-        Return Command("SELECT d.* FROM cmp_Formula_detail d JOIN cmp_Formula f ON f.cmpFormula_id = d.cmpFormula_id JOIN cmp_Formula_group g ON g.cmpFormulaGrp_id = f.cmpFormulaGrp_id WHERE g.staff_id = @staff ORDER BY d.cmpFormula_id, d.cmpFormulaDtl_order", "@staff", psStaffID)
+        Return Command("SELECT d.* FROM cmp_Formula_detail d JOIN cmp_Formula f ON f.cmpFormula_id = d.cmpFormula_id JOIN cmp_Formula_group g ON g.cmpFormulaGrp_id = f.cmpFormulaGrp_id WHERE g.staff_id = @staff ORDER BY d.cmpFormula_id, d.cmpFormulaDtl_order, d.herb_id", "@staff", psStaffID)
     End Function
 
     ''' <summary>
     ''' The herbs of one formula with their current stock.
     ''' </summary>
     Public Function GetPresDetail(ByVal psFormulaID As String) As MySqlCommand
-        Return Command("SELECT d.*, s.currentStk_herb_stk FROM cmp_Formula_detail d LEFT JOIN current_stock s ON s.herb_id = d.herb_id WHERE d.cmpFormula_id = @id ORDER BY d.cmpFormulaDtl_order", "@id", psFormulaID)
+        Return Command("SELECT d.*, s.currentStk_herb_stk FROM cmp_Formula_detail d LEFT JOIN current_stock s ON s.herb_id = d.herb_id WHERE d.cmpFormula_id = @id ORDER BY d.cmpFormulaDtl_order, d.herb_id", "@id", psFormulaID)
     End Function
 
     Public Function CMPMAXPresFormulaGroup() As MySqlCommand
