@@ -107,4 +107,19 @@ Public Class FormulaTests
         Assert.Equal({"HQ-000000011|H1", "HQ-000000014|H2"}, Rows("SELECT cmpFormula_id, herb_id FROM cmp_Formula_detail ORDER BY 1, 2"))
     End Sub
 
+    <Fact>
+    Public Sub bSaveCMPFromula_keeps_nothing_when_a_statement_fails()
+        Seed()
+        Dim ps As New clsPersonalSetting("en", 0)
+        Dim dbGrp = ps.CMPPresFormulaGroup("S1"), dbList = ps.CMPPresFormulaList("S1"), dbDtl = ps.CMPPresFormulaDtl("S1")
+        AddRow(dbGrp.DataTable, "cmpFormulaGrp_id", "1", "staff_id", "S1", "cmpFormulaGrp_name", "新組")
+        AddRow(dbDtl.DataTable, "cmpFormula_id", "HQ-000000011", "herb_id", "H1")
+        Dim sCaption As String = Nothing
+
+        Assert.False(WithMessage(Function() ps.bSaveCMPFromula(dbGrp, dbList, dbDtl, "S1", "HQ"), sCaption))
+
+        Assert.Equal("Error", sCaption)
+        Assert.Equal(3, Rows("SELECT * FROM cmp_Formula_group").Count)
+    End Sub
+
 End Class
