@@ -71,44 +71,21 @@ Public Class clsSQL
     ''' piMode 0 inserts, 1 updates, 2 deletes pRow's group, or the group psKey when pRow is Nothing.
     ''' </summary>
     Public Function SaveCMPFormulaGrp(ByVal piMode As Integer, ByVal psLocationID As String, ByVal psGroupMaxID As String, ByVal pRow As DataRow, ByVal psKey As String) As MySqlCommand
-        Select Case piMode
-            Case 0
-                Return InsertCommand("cmp_Formula_group", FORMULA_GRP_COLUMNS, pRow, "cmpFormulaGrp_id", sStoredID(pRow("cmpFormulaGrp_id"), psGroupMaxID))
-            Case 1
-                Return UpdateCommand("cmp_Formula_group", FORMULA_GRP_COLUMNS, 1, pRow)
-            Case Else
-                Return DeleteCommand("cmp_Formula_group", "cmpFormulaGrp_id", pRow, psKey)
-        End Select
+        Return SaveCommand(piMode, "cmp_Formula_group", FORMULA_GRP_COLUMNS, 1, "cmpFormulaGrp_id", pRow, psKey, {"cmpFormulaGrp_id"}, {psGroupMaxID})
     End Function
 
     ''' <summary>
     ''' piMode 2 deletes pRow's formula, or every formula of the group psKey when pRow is Nothing.
     ''' </summary>
     Public Function SaveCMPFormulaMain(ByVal piMode As Integer, ByVal psLocationID As String, ByVal psGroupMaxID As String, ByVal psListMaxID As String, ByVal pRow As DataRow, ByVal psKey As String) As MySqlCommand
-        Select Case piMode
-            Case 0
-                Return InsertCommand("cmp_Formula", FORMULA_COLUMNS, pRow, "cmpFormula_id", sStoredID(pRow("cmpFormula_id"), psListMaxID), "cmpFormulaGrp_id", sStoredID(pRow("cmpFormulaGrp_id"), psGroupMaxID))
-            Case 1
-                Return UpdateCommand("cmp_Formula", FORMULA_COLUMNS, 1, pRow)
-            Case Else
-                If pRow Is Nothing Then Return Command("DELETE FROM cmp_Formula WHERE cmpFormulaGrp_id = @key", "@key", psKey)
-                Return DeleteCommand("cmp_Formula", "cmpFormula_id", pRow, psKey)
-        End Select
+        Return SaveCommand(piMode, "cmp_Formula", FORMULA_COLUMNS, 1, "cmpFormulaGrp_id", pRow, psKey, {"cmpFormula_id", "cmpFormulaGrp_id"}, {psListMaxID, psGroupMaxID})
     End Function
 
     ''' <summary>
     ''' piMode 2 deletes pRow's herb, or every herb of the formula psKey when pRow is Nothing.
     ''' </summary>
     Public Function SaveCMPFormulaDetail(ByVal piMode As Integer, ByVal psLocationID As String, ByVal psListMaxID As String, ByVal pRow As DataRow, ByVal psKey As String) As MySqlCommand
-        Select Case piMode
-            Case 0
-                Return InsertCommand("cmp_Formula_detail", FORMULA_DTL_COLUMNS, pRow, "cmpFormula_id", sStoredID(pRow("cmpFormula_id"), psListMaxID))
-            Case 1
-                Return UpdateCommand("cmp_Formula_detail", FORMULA_DTL_COLUMNS, 2, pRow)
-            Case Else
-                If pRow Is Nothing Then Return Command("DELETE FROM cmp_Formula_detail WHERE cmpFormula_id = @key", "@key", psKey)
-                Return DeleteCommand("cmp_Formula_detail", "cmpFormula_id,herb_id", pRow, psKey)
-        End Select
+        Return SaveCommand(piMode, "cmp_Formula_detail", FORMULA_DTL_COLUMNS, 2, "cmpFormula_id", pRow, psKey, {"cmpFormula_id"}, {psListMaxID})
     End Function
 #End Region
 
@@ -152,38 +129,15 @@ Public Class clsSQL
     End Function
 
     Public Function SaveCMPAcupGrp(ByVal piMode As Integer, ByVal psLocationID As String, ByVal psGroupMaxID As String, ByVal pRow As DataRow, ByVal psKey As String) As MySqlCommand
-        Select Case piMode
-            Case 0
-                Return InsertCommand("cmp_acupoint_group", ACUP_GRP_COLUMNS, pRow, "cmpAcupGrp_id", sStoredID(pRow("cmpAcupGrp_id"), psGroupMaxID))
-            Case 1
-                Return UpdateCommand("cmp_acupoint_group", ACUP_GRP_COLUMNS, 1, pRow)
-            Case Else
-                Return DeleteCommand("cmp_acupoint_group", "cmpAcupGrp_id", pRow, psKey)
-        End Select
+        Return SaveCommand(piMode, "cmp_acupoint_group", ACUP_GRP_COLUMNS, 1, "cmpAcupGrp_id", pRow, psKey, {"cmpAcupGrp_id"}, {psGroupMaxID})
     End Function
 
     Public Function SaveCMPAcupMain(ByVal piMode As Integer, ByVal psLocationID As String, ByVal psGroupMaxID As String, ByVal psListMaxID As String, ByVal pRow As DataRow, ByVal psKey As String) As MySqlCommand
-        Select Case piMode
-            Case 0
-                Return InsertCommand("cmp_acupoint", ACUP_COLUMNS, pRow, "cmpAcup_id", sStoredID(pRow("cmpAcup_id"), psListMaxID), "cmpAcupGrp_id", sStoredID(pRow("cmpAcupGrp_id"), psGroupMaxID))
-            Case 1
-                Return UpdateCommand("cmp_acupoint", ACUP_COLUMNS, 1, pRow)
-            Case Else
-                If pRow Is Nothing Then Return Command("DELETE FROM cmp_acupoint WHERE cmpAcupGrp_id = @key", "@key", psKey)
-                Return DeleteCommand("cmp_acupoint", "cmpAcup_id", pRow, psKey)
-        End Select
+        Return SaveCommand(piMode, "cmp_acupoint", ACUP_COLUMNS, 1, "cmpAcupGrp_id", pRow, psKey, {"cmpAcup_id", "cmpAcupGrp_id"}, {psListMaxID, psGroupMaxID})
     End Function
 
     Public Function SaveCMPAcupDetail(ByVal piMode As Integer, ByVal psLocationID As String, ByVal psListMaxID As String, ByVal pRow As DataRow, ByVal psKey As String) As MySqlCommand
-        Select Case piMode
-            Case 0
-                Return InsertCommand("cmp_acupoint_detail", ACUP_DTL_COLUMNS, pRow, "cmpAcup_id", sStoredID(pRow("cmpAcup_id"), psListMaxID))
-            Case 1
-                Return UpdateCommand("cmp_acupoint_detail", ACUP_DTL_COLUMNS, 2, pRow)
-            Case Else
-                If pRow Is Nothing Then Return Command("DELETE FROM cmp_acupoint_detail WHERE cmpAcup_id = @key", "@key", psKey)
-                Return DeleteCommand("cmp_acupoint_detail", "cmpAcup_id,cmpAcupDtl_id", pRow, psKey)
-        End Select
+        Return SaveCommand(piMode, "cmp_acupoint_detail", ACUP_DTL_COLUMNS, 2, "cmpAcup_id", pRow, psKey, {"cmpAcup_id"}, {psListMaxID})
     End Function
 #End Region
 
@@ -278,10 +232,31 @@ Public Class clsSQL
     End Function
 
     ''' <summary>
-    ''' Inserts psColumns from pRow, create_by from pRow where it has one, and create_dt as now.
-    ''' pIDs pairs a column with the value that replaces pRow's.
+    ''' Builds the insert (piMode 0), update (1) or delete (2) of one template level. psColumns
+    ''' starts with its piKeys key columns. On insert each of psIDColumns gets its stored id from
+    ''' the matching max id in psMaxIDs. A delete with no row removes the rows whose psParent is
+    ''' psKey.
     ''' </summary>
-    Private Function InsertCommand(ByVal psTable As String, ByVal psColumns As String, ByVal pRow As DataRow, ParamArray pIDs() As Object) As MySqlCommand
+    Private Function SaveCommand(ByVal piMode As Integer, ByVal psTable As String, ByVal psColumns As String, ByVal piKeys As Integer, ByVal psParent As String, ByVal pRow As DataRow, ByVal psKey As String, ByVal psIDColumns() As String, ByVal psMaxIDs() As String) As MySqlCommand
+        Select Case piMode
+            Case 0
+                Dim cmd As MySqlCommand = InsertCommand(psTable, psColumns, pRow)
+                For i As Integer = 0 To psIDColumns.Length - 1
+                    cmd.Parameters("@" & psIDColumns(i)).Value = sStoredID(pRow(psIDColumns(i)), psMaxIDs(i))
+                Next
+                Return cmd
+            Case 1
+                Return UpdateCommand(psTable, psColumns, piKeys, pRow)
+            Case Else
+                If pRow Is Nothing Then Return Command("DELETE FROM " & psTable & " WHERE " & psParent & " = @key", "@key", psKey)
+                Return DeleteCommand(psTable, psColumns, piKeys, pRow)
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Inserts psColumns from pRow, create_by from pRow where it has one, and create_dt as now.
+    ''' </summary>
+    Private Function InsertCommand(ByVal psTable As String, ByVal psColumns As String, ByVal pRow As DataRow) As MySqlCommand
         Dim lstColumns As New List(Of String)(psColumns.Split(","c))
         Dim bStamp As Boolean = pRow.Table.Columns.Contains("create_by")
         If bStamp Then lstColumns.Add("create_by")
@@ -289,9 +264,6 @@ Public Class clsSQL
                                           ") VALUES (@" & String.Join(", @", lstColumns) & If(bStamp, ", NOW()", "") & ")")
         For Each sColumn As String In lstColumns
             cmd.Parameters.AddWithValue("@" & sColumn, pRow(sColumn))
-        Next
-        For i As Integer = 0 To pIDs.Length - 2 Step 2
-            cmd.Parameters("@" & pIDs(i)).Value = pIDs(i + 1)
         Next
         Return cmd
     End Function
@@ -318,15 +290,14 @@ Public Class clsSQL
     End Function
 
     ''' <summary>
-    ''' Deletes pRow by the key columns psKeys, or the row whose single key is psKey when pRow is
-    ''' Nothing.
+    ''' Deletes pRow by the first piKeys columns of psColumns, its key.
     ''' </summary>
-    Private Function DeleteCommand(ByVal psTable As String, ByVal psKeys As String, ByVal pRow As DataRow, ByVal psKey As String) As MySqlCommand
+    Private Function DeleteCommand(ByVal psTable As String, ByVal psColumns As String, ByVal piKeys As Integer, ByVal pRow As DataRow) As MySqlCommand
         Dim lstWhere As New List(Of String)
         Dim cmd As New MySqlCommand
-        For Each sKey As String In psKeys.Split(","c)
+        For Each sKey As String In psColumns.Split(","c).Take(piKeys)
             lstWhere.Add(sKey & " = @" & sKey)
-            cmd.Parameters.AddWithValue("@" & sKey, If(pRow Is Nothing, psKey, pRow(sKey)))
+            cmd.Parameters.AddWithValue("@" & sKey, pRow(sKey))
         Next
         cmd.CommandText = "DELETE FROM " & psTable & " WHERE " & String.Join(" AND ", lstWhere)
         Return cmd
