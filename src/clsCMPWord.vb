@@ -226,7 +226,7 @@ Public Class clsCMPWord
                 ' Single quotes in the item are doubled so the filter expression parses. In edit
                 ' mode asSQL1 leaves out the row being edited, so saving it with its own text is
                 ' not counted as a duplicate.
-                If dbWordContent.DataTable.Select("cmpWord_content = '" & psItem.Replace("'", "''") & "' AND cmpWord_type = '" & psCMPWordType.Trim & "'" & asSQL1).Length = 0 Then
+                If dbWordContent.DataTable.Select("cmpWord_content = '" & psItem.Trim.Replace("'", "''") & "' AND cmpWord_type = '" & psCMPWordType.Trim & "'" & asSQL1).Length = 0 Then
                     Select Case psMode
                         Case "ADD"
                             ' The maximum covers every staff member's rows in cmp_word_frequency,
@@ -385,7 +385,9 @@ Public Class clsCMPWord
 
         Try
             dr = pdt.NewRow
-            dr.Item("cmpWord_id") = sMaxItemID(pdtFull)
+            ' Rows added since the last save are not in the database yet, so the id also passes
+            ' theirs. A copy of pdt keeps the bound view's filter and sort out of it.
+            dr.Item("cmpWord_id") = Math.Max(CInt(sMaxItemID(pdtFull)), CInt(sMaxItemID(pdt.Copy)))
             dr.Item("staff_id") = psStaffID
             dr.Item("cmpWord_type") = psCMPWordType.Trim
             dr.Item("cmpWord_content") = psItem.Trim

@@ -93,6 +93,15 @@ Public Class CMPWordTests
         ' In edit mode the row being edited is left out of the check, so its own text passes.
         tc.EditMode = True
         Assert.True(tc.modifyCMPWordContent(0, "病名", "感冒", "S1", dv, "EDIT"))
+
+        ' Two phrases added before a save get different ids, so editing the second to the first's
+        ' text is still a duplicate.
+        tc.EditMode = False
+        tc.modifyCMPWordContent(0, "病名", "頭痛", "S1", dv, "ADD")
+        tc.modifyCMPWordContent(0, "病名", "咳嗽", "S1", dv, "ADD")
+        tc.EditMode = True
+        Assert.False(WithMessage(Function() tc.modifyCMPWordContent(5, "病名", "頭痛", "S1", dv, "EDIT"), sCaption))
+        Assert.Equal("咳嗽", grd.Rows(5).Cells("cmpWord_content").Value)
     End Sub
 
     <Fact>
