@@ -136,13 +136,13 @@ Public Class clsCMPWord
             'Column 
             Select Case msLang
                 Case "tc"
-                    clsOther.addColumn(pgrd, "類別", "cmpWord_type", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "類別", "cmpWord_type", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
                 Case "sc"
-                    clsOther.addColumn(pgrd, "类别", "cmpWord_type", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "类别", "cmpWord_type", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
                 Case "en"
-                    clsOther.addColumn(pgrd, "Type", "cmpWord_type", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "Type", "cmpWord_type", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
                 Case Else
-                    clsOther.addColumn(pgrd, "類別", "cmpWord_type", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "類別", "cmpWord_type", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
             End Select
             pgrd.DataSource = dbWordGrp.DataView
 
@@ -160,18 +160,18 @@ Public Class clsCMPWord
 
             pgrd.DataSource = Nothing
             'Column 
-            clsOther.addColumn(pgrd, "", "cmpWord_id", 0, 0, False, True, 0, Nothing, 16, Nothing)
-            clsOther.addColumn(pgrd, "", "staff_id", 0, 0, False, True, 0, Nothing, 16, Nothing)
-            clsOther.addColumn(pgrd, "", "cmpWord_type", 0, 0, False, True, 0, Nothing, 16, Nothing)
+            clsOther.addColumn(pgrd, "", "cmpWord_id", 0, 0, False, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
+            clsOther.addColumn(pgrd, "", "staff_id", 0, 0, False, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
+            clsOther.addColumn(pgrd, "", "cmpWord_type", 0, 0, False, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
             Select Case msLang
                 Case "tc"
-                    clsOther.addColumn(pgrd, "內容", "cmpWord_content", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "內容", "cmpWord_content", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
                 Case "sc"
-                    clsOther.addColumn(pgrd, "内容", "cmpWord_content", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "内容", "cmpWord_content", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
                 Case "en"
-                    clsOther.addColumn(pgrd, "Content", "cmpWord_content", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "Content", "cmpWord_content", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
                 Case Else
-                    clsOther.addColumn(pgrd, "內容", "cmpWord_content", 100, 0, True, True, 0, Nothing, 16, Nothing)
+                    clsOther.addColumn(pgrd, "內容", "cmpWord_content", 100, 0, True, True, 0, Nothing, DataGridViewContentAlignment.MiddleLeft, Nothing)
             End Select
 
             pgrd.DataSource = dbWordContent.DataView
