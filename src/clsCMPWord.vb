@@ -275,8 +275,6 @@ Public Class clsCMPWord
     Public Function saveCMPWord(ByVal psStaff As String) As Boolean
         Dim rowTarget As Object
         Dim adChanges As Object
-        Dim bComplete As Boolean
-        Dim sMax As Integer
 
         Try
             ' Every insert, update and delete below runs inside this transaction and is committed
@@ -286,9 +284,8 @@ Public Class clsCMPWord
             ' GetChanges returns Nothing when nothing has changed. An empty table makes the loop
             ' run zero times, and the transaction is still committed.
             adChanges = IIf(dbWordContent.DataTable.GetChanges Is Nothing, New DataTable, dbWordContent.DataTable.GetChanges)
-            sMax = adChanges.Rows.Count - 1
 
-            For i As Integer = 0 To sMax
+            For i As Integer = 0 To adChanges.Rows.Count - 1
                 rowTarget = adChanges.Rows(i)
                 If rowTarget.RowState = DataRowState.Added Then
                     If Not dbWordContent.bExNonQuery(clsSQL.insertCMPWordContent(rowTarget, psStaff), True, "", "tcma") Then
@@ -342,9 +339,7 @@ Public Class clsCMPWord
             Next
             adChanges = Nothing
 
-            bComplete = dbWordContent.bCommitTransaction(True)
-
-            If bComplete Then
+            If dbWordContent.bCommitTransaction(True) Then
                 Return True
             Else
                 Select Case msLang
@@ -380,7 +375,6 @@ Public Class clsCMPWord
     End Function
 
     Private Function addCMPWordContent(ByVal psCMPWordType As String, ByVal psItem As String, ByVal psStaffID As String, ByVal pdt As DataTable, ByVal pdtFull As DataTable) As Boolean
-        Dim sErrDesc As String = ""
         Dim dr As DataRow = Nothing
 
         Try
@@ -458,7 +452,7 @@ Public Class clsCMPWord
     ''' shows every row.
     ''' </summary>
     Public Function sFetchTypeFilter(ByVal psType As String) As String
-        Dim asFilter As Object = ""
+        Dim asFilter As String = ""
 
         Select Case psType
             Case "現病史", "现病史", "Complaint"
