@@ -869,7 +869,7 @@ Public Class clsPersonalSetting
         Dim c As ChineseChar = Nothing
         ' psItem must not be Nothing, because ToCharArray runs before the Try.
         Dim chars() As Char = psItem.ToCharArray
-        Dim polyPhone As String = ""
+        Dim sInitials As String = ""
 
         Try
             'Return pinyin Upper Case
@@ -879,10 +879,10 @@ Public Class clsPersonalSetting
                     ' Only the first listed reading of a character is used, and only its first
                     ' letter. Characters that are not Chinese add nothing, so "3號" gives one
                     ' letter and "ABC" gives "".
-                    polyPhone &= c.Pinyins(0).Substring(0, 1)
+                    sInitials &= c.Pinyins(0).Substring(0, 1)
                 End If
             Next
-            Return polyPhone
+            Return sInitials
 
         Catch ex As Exception
             EL.errLog(ex, "")
@@ -1364,14 +1364,14 @@ Public Class clsPersonalSetting
             tdb.beginTransaction(True, "")
             ' The Object declaration makes the Rows and RowState calls late-bound. No changes
             ' gives an empty table and zero passes.
-            Dim data As Object = IIf(pdbPersonalSetting.DataTable.GetChanges() Is Nothing, New DataTable, pdbPersonalSetting.DataTable.GetChanges())
-            For index As Integer = 0 To data.Rows.Count - 1
-                Select Case data.Rows(index).RowState
+            Dim dtSetting As Object = IIf(pdbPersonalSetting.DataTable.GetChanges() Is Nothing, New DataTable, pdbPersonalSetting.DataTable.GetChanges())
+            For index As Integer = 0 To dtSetting.Rows.Count - 1
+                Select Case dtSetting.Rows(index).RowState
                     Case DataRowState.Modified
                         ' The Modified branch passes the state as a literal and the Added branch
                         ' passes the row's own state. Either way SaveCMPPersonalSetting receives
                         ' that row's state.
-                        If Not tdb.bExNonQuery(clsSQL.SaveCMPPersonalSetting(psLocationID, data.Rows(index), DataRowState.Modified), True, "", "tcma") Then
+                        If Not tdb.bExNonQuery(clsSQL.SaveCMPPersonalSetting(psLocationID, dtSetting.Rows(index), DataRowState.Modified), True, "", "tcma") Then
                             Select Case msLang
                                 Case "tc" : MsgBox("儲存失敗", MsgBoxStyle.Critical, "錯誤")
                                 Case "sc" : MsgBox("储存失败", MsgBoxStyle.Critical, "錯誤")
@@ -1381,7 +1381,7 @@ Public Class clsPersonalSetting
                             Return False
                         End If
                     Case DataRowState.Added
-                        If Not tdb.bExNonQuery(clsSQL.SaveCMPPersonalSetting(psLocationID, data.Rows(index), data.Rows(index).RowState), True, "", "tcma") Then
+                        If Not tdb.bExNonQuery(clsSQL.SaveCMPPersonalSetting(psLocationID, dtSetting.Rows(index), dtSetting.Rows(index).RowState), True, "", "tcma") Then
                             Select Case msLang
                                 Case "tc" : MsgBox("儲存失敗", MsgBoxStyle.Critical, "錯誤")
                                 Case "sc" : MsgBox("储存失败", MsgBoxStyle.Critical, "錯誤")
@@ -1392,7 +1392,7 @@ Public Class clsPersonalSetting
                         End If
                 End Select
             Next
-            data = Nothing
+            dtSetting = Nothing
             If tdb.bCommitTransaction(True) Then
                 Return True
             Else
